@@ -48,7 +48,7 @@ Public Class clsPricing : Implements iJ2BasePI, IIBSPI, iJ2BaseSettingsPI, iPric
                                       Not o.TLQty.Equals(0D)
                                Order By oTH.THDate Descending
                                Take _Settings.ListLastNPrices
-                               Select (pDate:=oTH.THDate, TxPrice:=o.TLQty, TxUnitCode:=o.TLUnitCode, TxUnitValue:=o.TLUnitValueF, TxUnitNormalisedPrice:=(o.TLTaxAmountF / o.TLQty), CSCode:=oTH.THCSCode, CSName:=oTH.THName.Trim)
+                               Select (pDate:=oTH.THDate, TxPrice:=o.TLUnitPriceF, TxUnitCode:=o.TLUnitCode, TxUnitValue:=o.TLUnitValueF, TxUnitNormalisedPrice:=(o.TLNetAmountF / o.TLQty), CSCode:=oTH.THCSCode, CSName:=oTH.THName.Trim)
 
                     ' ToArray runs the whole query before AddRange, so L is either filled
                     ' completely or left empty when the query fails.
@@ -64,7 +64,7 @@ Public Class clsPricing : Implements iJ2BasePI, IIBSPI, iJ2BaseSettingsPI, iPric
                                       Not o.TLQty.Equals(0D)
                                Order By oTH.THDate Descending
                                Take _Settings.ListLastNPrices
-                               Select (pDate:=oTH.THDate, TxPrice:=o.TLQty, TxUnitCode:=o.TLUnitCode, TxUnitValue:=o.TLUnitValueF, TxUnitNormalisedPrice:=(o.TLTaxAmountF / o.TLQty), CSCode:=oTH.THCSCode, CSName:=oTH.THName.Trim)
+                               Select (pDate:=oTH.THDate, TxPrice:=o.TLUnitPriceF, TxUnitCode:=o.TLUnitCode, TxUnitValue:=o.TLUnitValueF, TxUnitNormalisedPrice:=(o.TLNetAmountF / o.TLQty), CSCode:=oTH.THCSCode, CSName:=oTH.THName.Trim)
 
                     L.AddRange(pRes.ToArray)
 

@@ -21,7 +21,8 @@ Namespace IBS_DAL
         <XmlAttribute> Public Property TLQty As Decimal
         <XmlAttribute> Public Property TLUnitCode As String
         <XmlAttribute> Public Property TLUnitValueF As Decimal
-        <XmlAttribute> Public Property TLTaxAmountF As Decimal
+        <XmlAttribute> Public Property TLUnitPriceF As Decimal
+        <XmlAttribute> Public Property TLNetAmountF As Decimal
     End Class
 
     Public Class Item

@@ -25,20 +25,20 @@ Public Class PricingTests
 
     Private Sub Row(Ref As Integer, Ledger As String, CS As String, Day As Integer, Code As String, Qty As Decimal)
         DB.TranHeads.Add(New TranHead With {.THSysRef = Ref, .THLedger = Ledger, .THCSCode = CS, .THDate = #2026-01-01#.AddDays(Day), .THName = " " & CS & " "})
-        DB.TranLines.Add(New TranLine With {.TLSysRef = Ref, .TLTranType = "S", .TLRefCode = Code, .TLQty = Qty, .TLUnitCode = "EA", .TLUnitValueF = 1, .TLTaxAmountF = Ref})
+        DB.TranLines.Add(New TranLine With {.TLSysRef = Ref, .TLTranType = "S", .TLRefCode = Code, .TLQty = Qty, .TLUnitCode = "EA", .TLUnitValueF = 1, .TLUnitPriceF = Ref, .TLNetAmountF = Ref * Qty})
     End Sub
 
     <Fact>
     Public Sub SalesPricesAreTheCustomersLatest()
         Row(1, "S", "C1", 1, "X", 1)
-        Row(2, "S", "C1", 3, "X", 1)
+        Row(2, "S", "C1", 3, "X", 4)
         Row(3, "S", "C1", 2, "X", 1)
         Row(4, "S", "C1", 9, "X", 0)
         Row(5, "S", "C2", 9, "X", 1)
         Row(6, "S", "C1", 9, "Y", 1)
         Row(7, "P", "C1", 9, "X", 1)
         Dim L = Plugin(New clsPluginSettings With {.ListLastNPrices = 2}.SerializeToXML).GetLatestPrices(DB, enumLedger.Sales, "C1", X)
-        Assert.Equal({2D, 3D}, L.Select(Function(r) r.TxUnitNormalisedPrice))
+        Assert.Equal({(2D, 2D), (3D, 3D)}, L.Select(Function(r) (r.TxPrice, r.TxUnitNormalisedPrice)))
         Assert.Equal("C1", L(0).CSName)
     End Sub
 
@@ -48,7 +48,7 @@ Public Class PricingTests
         Row(2, "P", "S2", 2, "X", 1)
         Row(3, "S", "S1", 3, "X", 1)
         Dim L = Plugin("").GetLatestPrices(DB, enumLedger.Purchases, "S1", X)
-        Assert.Equal({"S2 S2", "S1 S1"}, L.Select(Function(r) r.CSCode & " " & r.CSName))
+        Assert.Equal({"S2 S2 2 2", "S1 S1 1 1"}, L.Select(Function(r) $"{r.CSCode} {r.CSName} {r.TxPrice} {r.TxUnitNormalisedPrice}"))
     End Sub
 
     <Fact>
