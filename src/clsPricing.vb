@@ -211,13 +211,13 @@ Public Class clsPricing : Implements iJ2BasePI, IIBSPI, iJ2BaseSettingsPI, iPric
 
     Public ReadOnly Property AboutDate As Date Implements iJ2BasePI.AboutDate
         Get
-            Return [Assembly].GetExecutingAssembly.LastWriteTime
+            Return New FileInfo([Assembly].GetExecutingAssembly.Location).LastWriteTime
         End Get
     End Property
 
     Public ReadOnly Property AboutVersion As Version Implements iJ2BasePI.AboutVersion
         Get
-            Return [Assembly].GetExecutingAssembly.AssemblyVersion
+            Return [Assembly].GetExecutingAssembly.GetName.Version
         End Get
     End Property
 

@@ -11,18 +11,6 @@ Namespace NORVORA
         End Function
     End Module
 
-    Public Module AssemblyExtensions
-        <Extension>
-        Public Function LastWriteTime(A As [Assembly]) As Date
-            Return IO.File.GetLastWriteTime(A.Location)
-        End Function
-
-        <Extension>
-        Public Function AssemblyVersion(A As [Assembly]) As Version
-            Return A.GetName.Version
-        End Function
-    End Module
-
     Namespace J2Errors
         Public Class myAppException
             Inherits Exception
