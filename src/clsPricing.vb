@@ -136,14 +136,14 @@ Public Class clsPricing : Implements iJ2BasePI, IIBSPI, iJ2BaseSettingsPI, iPric
     ''' </summary>
     Public Sub EditSettings() Implements iJ2BaseSettingsPI.EditSettings
         Dim oPluginSettings As clsPluginSettings = Nothing
-        Dim setting1 As New PluginSettingsEventArgs With {.SettingAction = PluginSettingsEventArgs.enumSettingAction.GetSettings,
-                                                          .Plugin = Me, .SettingName = "General"}
+        Dim SettingArgs As New PluginSettingsEventArgs With {.SettingAction = PluginSettingsEventArgs.enumSettingAction.GetSettings,
+                                                             .Plugin = Me, .SettingName = "General"}
 
-        RaiseSettingAction(setting1)
+        RaiseSettingAction(SettingArgs)
         ' A missing value makes this return without doing anything, while GetSettings throws in
         ' the same case.
-        If setting1.SettingValue IsNot Nothing Then
-            oPluginSettings = clsPluginSettings.DeserializeFromXML(setting1.SettingValue)
+        If SettingArgs.SettingValue IsNot Nothing Then
+            oPluginSettings = clsPluginSettings.DeserializeFromXML(SettingArgs.SettingValue)
 
             ' Cancel starts True, so nothing is saved unless a PropertyGridSettings handler sets
             ' it to False.
@@ -153,9 +153,9 @@ Public Class clsPricing : Implements iJ2BasePI, IIBSPI, iJ2BaseSettingsPI, iPric
             If EA.Cancel = False Then
                 ' The same args object is sent back, so the setting name "General" stays unchanged
                 ' for the save.
-                setting1.SettingValue = oPluginSettings.SerializeToXML
-                setting1.SettingAction = PluginSettingsEventArgs.enumSettingAction.SetSettings
-                RaiseSettingAction(setting1)
+                SettingArgs.SettingValue = oPluginSettings.SerializeToXML
+                SettingArgs.SettingAction = PluginSettingsEventArgs.enumSettingAction.SetSettings
+                RaiseSettingAction(SettingArgs)
             End If
         End If
     End Sub
@@ -255,12 +255,12 @@ Public Class clsPricing : Implements iJ2BasePI, IIBSPI, iJ2BaseSettingsPI, iPric
         ' Gets Settings from the Hosting Application.
 
         If _Settings Is Nothing Then
-            Dim setting1 As New PluginSettingsEventArgs With {.SettingAction = PluginSettingsEventArgs.enumSettingAction.GetSettings,
-                                                              .Plugin = Me, .SettingName = "General"}
+            Dim SettingArgs As New PluginSettingsEventArgs With {.SettingAction = PluginSettingsEventArgs.enumSettingAction.GetSettings,
+                                                                 .Plugin = Me, .SettingName = "General"}
 
-            RaiseSettingAction(setting1)
-            If setting1.SettingValue IsNot Nothing Then
-                _Settings = clsPluginSettings.DeserializeFromXML(setting1.SettingValue)
+            RaiseSettingAction(SettingArgs)
+            If SettingArgs.SettingValue IsNot Nothing Then
+                _Settings = clsPluginSettings.DeserializeFromXML(SettingArgs.SettingValue)
             Else
                 Throw New Exception("Could not get Settigns for this Plugin!")
             End If
